@@ -1,0 +1,57 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents SourceTextBox As TextBox
+    Friend WithEvents sendFileTextBox As TextBox
+    Friend WithEvents AreaGroupBox As GroupBox
+    Friend WithEvents OptionGroupBox As GroupBox
+    Friend WithEvents SendFileLabel As Label
+    Friend WithEvents SourceLabel As Label
+    Friend WithEvents PeriodGroupBox As GroupBox
+    Friend WithEvents foreverButton As Button
+    Friend WithEvents nextMonthButton As Button
+    Friend WithEvents nextWeekButton As Button
+    Friend WithEvents tomorrowButton As Button
+    Friend WithEvents thisYearButton As Button
+    Friend WithEvents thisMonthButton As Button
+    Friend WithEvents thisWeekButton As Button
+    Friend WithEvents todayButton As Button
+    Friend WithEvents opRadioButton1 As RadioButton
+    Friend WithEvents opRadioButton4 As RadioButton
+    Friend WithEvents opRadioButton0 As RadioButton
+    Friend WithEvents opRadioButton3 As RadioButton
+    Friend WithEvents opRadioButton5 As RadioButton
+    Friend WithEvents opRadioButton2 As RadioButton
+    Friend WithEvents monitorPictureBox As PictureBox
+    Friend WithEvents PreviewNavPanel As Panel
+    Friend WithEvents prevPageButton As Button
+    Friend WithEvents previewPageLabel As Label
+    Friend WithEvents nextPageButton As Button
+    Friend WithEvents deletePageButton As Button
+    Friend WithEvents Year1Button As Button
+    Friend WithEvents month1Button As Button
+    Friend WithEvents week1Button As Button
+    Friend WithEvents thisNendoButton As Button
+    Friend WithEvents refButton As Button
+    Friend WithEvents kikan3Button As Button
+    Friend WithEvents kikan2Button As Button
+    Friend WithEvents kikan1Button As Button
+    Friend WithEvents WaitTrackBar As DarkSlider
+    Friend WithEvents WaitLabel As Label
+    Friend WithEvents DefaultWaitCheckBox As CheckBox
+    Friend WithEvents ExcelScalePanel As Panel
+    Friend WithEvents ExcelScaleModeComboBox As ComboBox
+    Friend WithEvents ExcelPrintSettingsButton As Button
+    Friend WithEvents ExcelScaleLabel As Label
+    Friend WithEvents ToolTip1 As ToolTip
+    Friend WithEvents sendFileTypeLabel As Label
+    Friend WithEvents SourceFilePanel As Panel
+    Friend WithEvents ContPanel As Panel
+    Friend WithEvents WaitPanel As Panel
+    Friend WithEvents SendFilePanel As Panel
+    Friend WithEvents DisplayPeriodGroupBox As GroupBox
+    Friend WithEvents StartDateLabel As Label
+    Friend WithEvents StartDatePicker As DateTimePicker
+    Friend WithEvents EndDateLabel As Label
+    Friend WithEvents EndDatePicker As DateTimePicker
+End Class
