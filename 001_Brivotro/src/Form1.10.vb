@@ -202,8 +202,8 @@ Partial Public Class Form1
 
                                             ' Released after Close and Quit, so the COM objects
                                             ' are not used after release.
-                                            System.Runtime.InteropServices.Marshal.ReleaseComObject(powerPointPresentation)
-                                            System.Runtime.InteropServices.Marshal.ReleaseComObject(powerPointApp)
+                                            releaseComObject(powerPointPresentation)
+                                            releaseComObject(powerPointApp)
                                             Console.WriteLine("変換が完了しました。")
                                             If showResendProgress Then
                                                 updateExcelProgress(96, "PowerPointの登録が完了しました")

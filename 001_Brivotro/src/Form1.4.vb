@@ -55,7 +55,7 @@ Partial Public Class Form1
         Try
             ' The file is read as Shift_JIS. An empty file leaves the label unchanged, while a
             ' read error shows "Source".
-            Using reader As New StreamReader(homeDir & "\TypeConfig.dat", System.Text.Encoding.GetEncoding("Shift_JIS"))
+            Using reader As New StreamReader(TypeConfigPath, System.Text.Encoding.GetEncoding("Shift_JIS"))
 
                 ' ファイルの内容をすべて読み込む
                 Dim text As String = reader.ReadToEnd.Trim

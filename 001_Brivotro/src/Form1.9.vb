@@ -7,8 +7,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Const DTM_SETMCSTYLE As Integer = &H100B
-    Const DTM_GETMCSTYLE As Integer = &H100C
 
     ''' <summary>
     ''' Deletes the converted PNGs whose numeric suffix is in deletedPageNumbers, then renames the
