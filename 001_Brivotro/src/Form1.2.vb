@@ -300,7 +300,7 @@ Partial Public Class Form1
         AddHandler areaConfigMenuItem.Click, Sub(sender As Object, e As EventArgs) showAreaConfigDialog()
 
         Dim excelPrintConfigMenuItem As ToolStripMenuItem = New ToolStripMenuItem("Excel出力設定(&E)...")
-        AddHandler excelPrintConfigMenuItem.Click, Sub(sender As Object, e As EventArgs) showOptionConfigDialog()
+        AddHandler excelPrintConfigMenuItem.Click, Sub(sender As Object, e As EventArgs) showExcelPrintSettingsDialog()
 
         credentialMenuItem = New ToolStripMenuItem("資格情報設定(&C)...")
         credentialMenuItem.CheckOnClick = False

@@ -574,7 +574,9 @@ Partial Public Class Form1
                             Catch ex As Exception
                             End Try
                             ' Closing the form ends Application.Run on the progress thread and
-                            ' lets it exit.
+                            ' lets it exit. The form is enabled first, because a disabled form
+                            ' ignores Close under Mono.
+                            progressForm.Enabled = True
                             progressForm.Close()
                         End Sub))
                 Catch ex As Exception
