@@ -26,8 +26,8 @@ Partial Public Class Form1
     ''' <summary>
     ''' The save folder and the work folder are the same directory.
     ''' </summary>
-    Dim saveDir As String = homeDir & "\tmp"
-    Dim workDir As String = homeDir & "\tmp"
+    Dim saveDir As String = Path.Combine(homeDir, "tmp")
+    Dim workDir As String = Path.Combine(homeDir, "tmp")
     Public AreaConfigPath As String = Path.Combine(homeDir, "areaConfig.dat")
     Public OptionConfigPath As String = Path.Combine(homeDir, "optionConfig.dat")
     Public TypeConfigPath As String = Path.Combine(homeDir, "typeConfig.dat")

@@ -107,7 +107,9 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Using g As Graphics = Graphics.FromImage(image)
                     g.Clear(Color.White)
                 End Using
-                image.Save(FileName, Imaging.ImageFormat.Png)
+                Using stream As FileStream = File.Create(FileName)
+                    image.Save(stream, Imaging.ImageFormat.Png)
+                End Using
             End Using
         End Sub
     End Class

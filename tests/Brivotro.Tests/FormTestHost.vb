@@ -18,9 +18,18 @@ Public Module FormTestHost
     Private ReadOnly dialogHandlers As New List(Of Func(Of Form, Boolean))()
     Private ReadOnly answeredBoxes As New HashSet(Of Form)()
 
+    Private uiMarshaller As Control
+
+    ''' <summary>
+    ''' Runs the body on the one UI thread of the test run, inside its message loop, and waits for
+    ''' it. Mono's Windows Forms keeps state for the whole process, so every test shares that
+    ''' thread; the forms a test leaves open are disposed after it.
+    ''' </summary>
     Public Sub RunUi(body As Func(Of Task))
+        If uiMarshaller Is Nothing Then StartUiThread()
+        Dim done As New ManualResetEventSlim()
         Dim work As Task = Nothing
-        Dim uiThread As New Thread(
+        uiMarshaller.BeginInvoke(New MethodInvoker(
             Sub()
                 Messages.Clear()
                 dialogHandlers.Clear()
@@ -30,29 +39,36 @@ Public Module FormTestHost
                 For Each configFile In {"areaConfig.dat", "optionConfig.dat", "typeConfig.dat"}
                     File.Delete(Path.Combine(HomeDir, configFile))
                 Next
-                Dim loopContext As New ApplicationContext()
+                work = body()
+                work.ContinueWith(Sub(finished)
+                                      For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
+                                          openForm.Dispose()
+                                      Next
+                                      Brivotro.My.MyProject.Forms.Form1 = Nothing
+                                      done.Set()
+                                  End Sub, TaskScheduler.FromCurrentSynchronizationContext())
+            End Sub))
+        Assert.True(done.Wait(120000), "the test did not finish; messages: " & String.Join(" | ", Messages))
+        If work.IsFaulted Then ExceptionDispatchInfo.Capture(work.Exception.InnerException).Throw()
+    End Sub
+
+    Private Sub StartUiThread()
+        Dim ready As New ManualResetEventSlim()
+        Dim uiThread As New Thread(
+            Sub()
+                uiMarshaller = New Control()
+                uiMarshaller.CreateControl()
+                SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
                 Dim answerTimer As New System.Windows.Forms.Timer() With {.Interval = 50}
                 AddHandler answerTimer.Tick, AddressOf AnswerOpenForms
                 answerTimer.Start()
-                ' The body starts inside the message loop, where the program's own code runs.
-                Dim starter As New System.Windows.Forms.Timer() With {.Interval = 1}
-                AddHandler starter.Tick, Sub()
-                                             starter.Stop()
-                                             SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-                                             work = body()
-                                             work.ContinueWith(Sub(done) loopContext.ExitThread(), TaskScheduler.FromCurrentSynchronizationContext())
-                                         End Sub
-                starter.Start()
-                Application.Run(loopContext)
-                answerTimer.Stop()
-                For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
-                    openForm.Dispose()
-                Next
+                ready.Set()
+                Application.Run()
             End Sub)
+        uiThread.IsBackground = True
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.Start()
-        uiThread.Join()
-        If work.IsFaulted Then ExceptionDispatchInfo.Capture(work.Exception.InnerException).Throw()
+        ready.Wait()
     End Sub
 
     ''' <summary>Runs the handler once, on the first shown form of type T.</summary>
@@ -90,7 +106,7 @@ Public Module FormTestHost
     Public Async Function WaitFor(condition As Func(Of Boolean), Optional timeoutMilliseconds As Integer = 20000) As Task
         Dim watch = Stopwatch.StartNew()
         Do Until condition()
-            Assert.True(watch.ElapsedMilliseconds < timeoutMilliseconds, "timed out")
+            Assert.True(watch.ElapsedMilliseconds < timeoutMilliseconds, "timed out; messages: " & String.Join(" | ", Messages))
             Await Task.Delay(20)
         Loop
     End Function
