@@ -71,11 +71,13 @@ Public Module FormTestHost
         ready.Wait()
     End Sub
 
-    ''' <summary>Runs the handler once, on the first shown form of type T.</summary>
-    Public Sub OnDialog(Of T As Form)(handler As Action(Of T))
+    ''' <summary>Runs the handler once, on the first shown form of type T (with this title).</summary>
+    Public Sub OnDialog(Of T As Form)(handler As Action(Of T), Optional title As String = Nothing)
         dialogHandlers.Add(Function(openForm)
-                               If TypeOf openForm IsNot T OrElse Not openForm.Visible Then Return False
-                               handler(CType(openForm, T))
+                               If TypeOf openForm IsNot T OrElse Not openForm.Visible OrElse (title IsNot Nothing AndAlso openForm.Text <> title) Then Return False
+                               ' Posted, so that the timer that answers message boxes keeps ticking
+                               ' while the handler runs.
+                               uiMarshaller.BeginInvoke(handler, openForm)
                                Return True
                            End Function)
     End Sub
@@ -144,9 +146,23 @@ Public Module FormTestHost
         Raise(TileButton(mainWindow, areaName, buttonText), "OnMouseDown", New MouseEventArgs(mouseButton, 1, 5, 5, 0))
     End Sub
 
+    Public Sub ClickMenu(mainWindow As Brivotro.Form1, itemText As String)
+        Dim menu = mainWindow.Controls.OfType(Of MenuStrip)().First()
+        Dim items = menu.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(top) top.DropDownItems.OfType(Of ToolStripMenuItem)())
+        items.First(Function(item) item.Text = itemText).PerformClick()
+    End Sub
+
     Public Function NewFolder() As String
         Dim folder = Path.Combine(Path.GetTempPath(), "brivotro-test-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Return folder
+    End Function
+
+    ''' <summary>Presses or releases Shift on the X display, as the user's keyboard would.</summary>
+    Public Async Function HoldShift(window As Form, held As Boolean) As Task
+        window.Activate()
+        Await Pump(100)
+        Process.Start("xdotool", If(held, "keydown", "keyup") & " shift").WaitForExit()
+        Await WaitFor(Function() ((Control.ModifierKeys And Keys.Shift) = Keys.Shift) = held)
     End Function
 End Module
