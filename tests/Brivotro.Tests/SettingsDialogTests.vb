@@ -65,4 +65,69 @@ Public Class SettingsDialogTests
               End Function)
         File.Delete(configPath)
     End Sub
+
+    <Fact>
+    Public Sub AreaSettingsSavesTheEditedRowsAndTheTilesFollow()
+        RunUi(Async Function()
+                  Dim mainWindow = Await ShowMainWindow("A,/boards/a", "B,/boards/b")
+                  OnDialog(Of Brivotro.AreaConfigForm)(
+                      Sub(dialog)
+                          Dim grid = dialog.AreaGridView
+                          grid.Rows(1).Selected = True
+                          Raise(dialog.btnUp, "OnClick", EventArgs.Empty)
+                          grid.ClearSelection()
+                          Raise(dialog.BtnAdd, "OnClick", EventArgs.Empty)
+                          Raise(dialog.BtnAdd, "OnClick", EventArgs.Empty)
+                          grid.Rows(2).SetValues("C", "/boards/c")
+                          grid.Rows(3).SetValues("", "/boards/nameless")
+                          grid.Rows(1).Selected = True
+                          Raise(dialog.btnRemove, "OnClick", EventArgs.Empty)
+                          Raise(dialog.btnSave, "OnClick", EventArgs.Empty)
+                      End Sub)
+                  ClickMenu(mainWindow, "表示先エリア設定(&A)...")
+                  Assert.Equal({"B,/boards/b", "C,/boards/c"}, File.ReadAllLines(mainWindow.AreaConfigPath))
+                  Assert.Equal({"B", "C"}, AllControls(mainWindow.AreaGroupBox).OfType(Of Label)().Select(Function(label) label.Text))
+              End Function)
+    End Sub
+
+    <Fact>
+    Public Sub HighlightSettingsSaveWritesTheFourColours()
+        RunUi(Async Function()
+                  Dim mainWindow = Await ShowMainWindow("A," & NewFolder())
+                  OnDialog(Of Brivotro.OptionConfigForm)(Sub(dialog) Raise(dialog.btnSave, "OnClick", EventArgs.Empty))
+                  Await HoldShift(mainWindow, True)
+                  Raise(mainWindow.OptionGroupBox, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 30, 10, 0))
+                  Await HoldShift(mainWindow, False)
+                  Assert.Equal({"赤枠,Red", "黄枠,Yellow", "青枠,Blue", "緑枠,Green"}, File.ReadAllLines(mainWindow.OptionConfigPath, Text.Encoding.GetEncoding("Shift_JIS")))
+              End Function)
+    End Sub
+
+    <Fact>
+    Public Sub CredentialSettingsComeBackAndResetRestoresTheDefaults()
+        File.Delete(Brivotro.CredentialSettingsData.ConfigPath)
+        RunUi(Async Function()
+                  Dim mainWindow = Await ShowMainWindow("A," & NewFolder())
+                  Dim shown As Object() = Nothing
+                  Dim textBoxes = Function(dialog As Form) AllControls(dialog).OfType(Of TextBox)().ToList()
+                  OnDialog(Of Brivotro.CredentialSettingsForm)(
+                      Sub(dialog)
+                          AllControls(dialog).OfType(Of CheckBox)().First().Checked = True
+                          textBoxes(dialog)(0).Text = " boarduser "
+                          textBoxes(dialog)(1).Text = "p w"
+                          Raise(AllControls(dialog).OfType(Of Button)().First(Function(button) button.Text = "保存"), "OnClick", EventArgs.Empty)
+                      End Sub)
+                  ClickMenu(mainWindow, "資格情報設定(&C)...")
+                  OnDialog(Of Brivotro.CredentialSettingsForm)(
+                      Sub(dialog)
+                          Dim read = Function() New Object() {AllControls(dialog).OfType(Of CheckBox)().First().Checked, textBoxes(dialog)(0).Text, textBoxes(dialog)(1).Text}
+                          shown = read()
+                          Raise(AllControls(dialog).OfType(Of Button)().First(Function(button) button.Text = "既定値に戻す"), "OnClick", EventArgs.Empty)
+                          shown = shown.Concat(read()).ToArray()
+                          dialog.Close()
+                      End Sub)
+                  ClickMenu(mainWindow, "資格情報設定(&C)...")
+                  Assert.Equal(New Object() {True, "boarduser", "p w", False, "icv_user", "password"}, shown)
+              End Function)
+        File.Delete(Brivotro.CredentialSettingsData.ConfigPath)
+    End Sub
 End Class
