@@ -56,6 +56,7 @@ namespace Windows.Data.Pdf
         public static Task<PdfDocument> LoadFromStreamAsync(IRandomAccessStream inputStream) {
             return Task.Run(() => {
                 var doc = new PdfDocument(System.IO.Path.GetTempFileName());
+                AppDomain.CurrentDomain.ProcessExit += (sender, e) => System.IO.File.Delete(doc.pdfPath);
                 using (var file = System.IO.File.Create(doc.pdfPath)) {
                     inputStream.Stream.Position = 0;
                     inputStream.Stream.CopyTo(file);

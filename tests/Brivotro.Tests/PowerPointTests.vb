@@ -10,6 +10,10 @@ Public Class PowerPointTests
                       Raise(mainWindow.nextPageButton, "OnClick", EventArgs.Empty)
                       Assert.Equal($"スライド {slide}（元ページ {slide}）", mainWindow.ToolTip1.GetToolTip(mainWindow.previewPageLabel))
                   Next
+                  ' On the last page the next button is inactive and a click does not move.
+                  Raise(mainWindow.nextPageButton, "OnClick", EventArgs.Empty)
+                  Assert.Equal("ページ 3 / 3", mainWindow.previewPageLabel.Text)
+                  Assert.Equal(New Object() {True, False}, New Object() {mainWindow.prevPageButton.Tag, mainWindow.nextPageButton.Tag})
                   Assert.Equal("deck", mainWindow.sendFileTextBox.Text)
               End Function)
     End Sub
