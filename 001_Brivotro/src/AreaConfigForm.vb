@@ -85,9 +85,9 @@ Public Class AreaConfigForm
             For Each line In lines
                 ' 空白行はスキップ
                 If String.IsNullOrWhiteSpace(line) Then Continue For
-                ' Only the first two fields are used, so text after a second comma is dropped on
-                ' load.
-                Dim parts = line.Split(",")
+                ' Names are saved with their commas replaced, so the first comma ends the name and
+                ' the rest of the line, commas included, is the path.
+                Dim parts = line.Split(New Char() {","c}, 2)
                 ' Lines without a comma are skipped rather than loaded with an empty path.
                 If parts.Length < 2 Then Continue For
                 AreaGridView.Rows.Add(parts(0).Trim(), parts(1).Trim())

@@ -53,12 +53,18 @@ Public Class CredentialManager
     Private Shared Function CredDelete(targetName As String, type As UInteger, flags As UInteger) As Boolean
     End Function
 
+    <DllImport("advapi32.dll", SetLastError:=True)>
+    Private Shared Sub CredFree(buffer As IntPtr)
+    End Sub
+
     ' 資格情報が存在するか確認
     Public Shared Function CredentialExists(target As String) As Boolean
         Dim pCred As IntPtr = IntPtr.Zero
         ' Only the domain password type is looked up, so a generic credential with the same target
         ' returns False.
         Dim result = CredRead(target, CRED_TYPE_DOMAIN_PASSWORD, 0, pCred)
+        ' The credential that CredRead allocated is released at once; only its existence is used.
+        If result Then CredFree(pCred)
         Return result
     End Function
 

@@ -13,12 +13,14 @@ Public Class ExplorerHelper
 
         ' 開いているエクスプローラープロセスをチェック
         Dim processes = Process.GetProcessesByName("explorer")
-        ' Only each explorer process's main window is checked. It matches when its title contains
-        ' the last segment of the path.
+        ' Only each explorer process's main window is checked. It matches when its title is the
+        ' last segment of the path, trailing separators ignored. A drive root has no such segment
+        ' and always opens a new window.
+        Dim folderName As String = IO.Path.GetFileName(folderPath.TrimEnd("\"c, "/"c))
         For Each p In processes
             Try
                 ' 対象フォルダを持つウィンドウを探す
-                If Not String.IsNullOrEmpty(p.MainWindowTitle) AndAlso p.MainWindowTitle.Contains(IO.Path.GetFileName(folderPath)) Then
+                If folderName <> "" AndAlso String.Equals(p.MainWindowTitle, folderName, StringComparison.OrdinalIgnoreCase) Then
                     SetForegroundWindow(p.MainWindowHandle)
                     isOpened = True
                     Exit For

@@ -210,9 +210,10 @@ Partial Public Class Form1
                                             End If
                                         Catch ex As System.Runtime.InteropServices.COMException
                                             MessageBox.Show("このPCにはパワーポイントがインストールされていない為、送信できません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
-
+                                            Exit Sub
                                         Catch ex As Exception
                                             MessageBox.Show("このPCにはパワーポイントがインストールされていない為、送信できません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                            Exit Sub
                                         End Try
 
                                     Case ".xlsx", ".xlsm", ".xls", ".xlsb"

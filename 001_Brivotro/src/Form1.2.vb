@@ -23,8 +23,9 @@ Partial Public Class Form1
 
         Call layoutRootChrome()
 
+        ' A saved distance that no longer fits beside Panel2 falls back to 270.
         Dim splitterDistance As Integer = My.Settings.SplitterDistance
-        If splitterDistance > MainFadeDurationMs Then
+        If splitterDistance > SplitContainer1.Width - SplitContainer1.Panel2MinSize Then
             splitterDistance = 270
         End If
 
@@ -128,8 +129,10 @@ Partial Public Class Form1
         Call initializeExcelScaleModeComboBox()
         Call loadExcelPrintConfig()
         Call updateExcelScalePanelVisibility()
-        Call updatePreviewNavigation()
+        ' The navigation state is applied after the visual design, so inactive page buttons do not
+        ' keep the design's active styles.
         Call applyMainVisualDesign()
+        Call updatePreviewNavigation()
         Call layoutResponsiveMainForm()
         Call refreshSourceTextBoxLayout()
     End Sub

@@ -398,12 +398,12 @@ Partial Public Class Form1
             Return
         End If
 
-        ' Each line is read as Shift_JIS text of the form name,folder. Lines with fewer than
-        ' two fields are skipped and fields after the second are ignored. A folder path cannot
-        ' contain a comma. Duplicate names are kept.
+        ' Each line is read as Shift_JIS text of the form name,folder. Lines without a comma
+        ' are skipped. The first comma ends the name, so a folder path may contain commas.
+        ' Duplicate names are kept.
         Dim lines = File.ReadAllLines(AreaConfigPath, Encoding.GetEncoding("Shift_JIS"))
         For Each line In lines
-            Dim parts = line.Split(","c)
+            Dim parts = line.Split(New Char() {","c}, 2)
             If parts.Length < 2 Then Continue For
             Dim name = parts(0).Trim()
             Dim folder = parts(1).Trim()
@@ -413,7 +413,10 @@ Partial Public Class Form1
 
     Private Sub layoutSendButton()
         ' Rebuilt from scratch on every AreaGroupBox resize, so the tiles follow the current
-        ' width and area list.
+        ' width and area list. The old tiles are disposed, which releases their window handles.
+        For Each oldControl As Control In AreaGroupBox.Controls.Cast(Of Control)().ToArray()
+            oldControl.Dispose()
+        Next
         AreaGroupBox.Controls.Clear()
 
         If areaConfigs Is Nothing OrElse areaConfigs.Count = 0 Then Exit Sub

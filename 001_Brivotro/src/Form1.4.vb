@@ -334,7 +334,7 @@ Partial Public Class Form1
             pageSetup.PrintHeadings = False
 
             ' Zoom is cleared before the fit settings below, because Excel only honours FitToPages
-            ' when Zoom is False.
+            ' when Zoom is False. The custom percent mode sets Zoom again.
             pageSetup.Zoom = False
 
             Select Case scaleMode
@@ -352,6 +352,9 @@ Partial Public Class Form1
                 Case ExcelScaleMode.FitHeight
                     pageSetup.FitToPagesWide = False
                     pageSetup.FitToPagesTall = 1
+
+                Case ExcelScaleMode.CustomPercent
+                    pageSetup.Zoom = excelCustomScalePercent
 
             End Select
 

@@ -488,6 +488,8 @@ Partial Public Class Form1
                     progressLabel.Text = excelProgressBaseMessage
                 End Sub
                 progressTimer.Start()
+                ' closeExcelProgress finds the timer through the form's Tag to stop and dispose it.
+                progressForm.Tag = progressTimer
 
                 excelProgressForm = progressForm
                 excelProgressBar = progressBarControl

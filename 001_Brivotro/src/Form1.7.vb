@@ -42,7 +42,9 @@ Partial Public Class Form1
                     ' 一度24bppRgbへ正規化してから画素を調べることで、
                     ' 8ビット/チャンネルの RGB 値として安定して取り込める。
                     Using normalizationGraphics As Graphics = Graphics.FromImage(normalizedImage)
-                        normalizationGraphics.DrawImageUnscaled(sourceImage, 0, 0)
+                        ' Drawn into the full pixel rectangle, so a source DPI other than 96 does
+                        ' not scale the copy.
+                        normalizationGraphics.DrawImage(sourceImage, New Rectangle(0, 0, sourceWidth, sourceHeight))
                     End Using
 
                     Dim fullRect As New Rectangle(0, 0, sourceWidth, sourceHeight)

@@ -43,11 +43,12 @@ Partial Public Class Form1
 
         For Each pngFile As Tuple(Of Integer, String) In pngFiles
             If deletedPageNumbers.Contains(pngFile.Item1) Then
-                ' A failed delete is ignored. That file stays under its old name and is left out
-                ' of keptFiles, so it is not renumbered.
+                ' A failed delete stops the registration with its error, because the page would
+                ' otherwise stay under its old name and be sent.
                 Try
                     File.Delete(pngFile.Item2)
                 Catch ex As Exception
+                    Throw
                 End Try
             Else
                 keptFiles.Add(pngFile.Item2)

@@ -128,9 +128,9 @@ Public NotInheritable Class UiTheme
     Private Shared Sub themedForm_Shown(sender As Object, e As EventArgs)
         Dim form = TryCast(sender, Form)
         If form Is Nothing Then Exit Sub
-        ' The whole tree is restyled on every show and activation. ApplyControl sends every Button
-        ' through StyleButton, so variant button styles set elsewhere are replaced on each pass
-        ' unless reapplied.
+        ' The whole tree is restyled on every show and activation. ApplyControl gives the base
+        ' StyleButton only to buttons that are not flat yet, so variant button styles set elsewhere
+        ' are kept.
         ApplyControlTree(form)
         ApplyNativeThemeRecursive(form)
         ReapplyMenuTheme(form)
@@ -223,7 +223,7 @@ Public NotInheritable Class UiTheme
             Dim b As Button = CType(control, Button)
             If String.Equals(b.AccessibleDescription, "HistoryPlaceholder", StringComparison.Ordinal) Then
                 StyleHistoryPlaceholderButton(b)
-            Else
+            ElseIf b.FlatStyle <> FlatStyle.Flat Then
                 StyleButton(b)
             End If
         ElseIf TypeOf control Is GroupBox Then
@@ -236,7 +236,7 @@ Public NotInheritable Class UiTheme
             t.Font = BaseFont
             t.BackColor = SurfaceColor
             t.ForeColor = TextColor
-            If t.Tag IsNot Nothing AndAlso String.Equals(CStr(t.Tag), "BorderlessDateInput", StringComparison.Ordinal) Then
+            If t.Tag IsNot Nothing AndAlso String.Equals(TryCast(t.Tag, String), "BorderlessDateInput", StringComparison.Ordinal) Then
                 t.BorderStyle = BorderStyle.None
             Else
                 t.BorderStyle = BorderStyle.FixedSingle

@@ -1,8 +1,8 @@
 /*
- * Stand-in for the Windows credential store (advapi32.dll CredWrite, CredRead, CredDelete),
- * which is not on these machines. Mono resolves a DllImport of advapi32.dll to libadvapi32.so in
- * the program's folder. Entries (type, target name, user name, password blob) are kept in
- * ~/.credential-store-standin, one line each, so that they last between runs as
+ * Stand-in for the Windows credential store (advapi32.dll CredWrite, CredRead, CredFree,
+ * CredDelete), which is not on these machines. Mono resolves a DllImport of advapi32.dll to
+ * libadvapi32.so in the program's folder. Entries (type, target name, user name, password blob)
+ * are kept in ~/.credential-store-standin, one line each, so that they last between runs as
  * CRED_PERSIST_ENTERPRISE entries do. Strings are UTF-16, as in CREDENTIALW.
  */
 #include <stdint.h>
@@ -152,4 +152,14 @@ int CredRead(const WCHAR *target, uint32_t type, uint32_t flags, CREDENTIALW **c
 int CredDelete(const WCHAR *target, uint32_t type, uint32_t flags) {
     (void)flags;
     return remove_entry(target, type);
+}
+
+/* Releases a credential that CredRead returned. */
+void CredFree(void *buffer) {
+    CREDENTIALW *credential = buffer;
+    if (!credential) return;
+    free(credential->TargetName);
+    free(credential->UserName);
+    free(credential->CredentialBlob);
+    free(credential);
 }

@@ -39,6 +39,24 @@ Public Class PowerPointTests
     End Sub
 
     <Fact>
+    Public Sub PresentationGoneBeforeSendingIsNotReportedAsSent()
+        RunUi(Async Function()
+                  File.WriteAllText(Path.Combine(HomeDir, "typeConfig.dat"), "Png")
+                  Dim area = NewFolder()
+                  Dim mainWindow = Await ShowMainWindow("A," & area)
+                  Dim deck = WritePptx(NewFolder(), "deck.pptx", 2)
+                  DropFile(mainWindow, deck)
+                  Await WaitFor(Function() mainWindow.previewPageLabel.Text = "ページ 1 / 2")
+                  File.Delete(deck)
+                  ClickTileButton(mainWindow, "A", "追加登録")
+                  Await WaitFor(Function() Messages.Count = 1)
+                  Await Pump(300)
+                  Assert.Equal({"このPCにはパワーポイントがインストールされていない為、送信できません。"}, Messages)
+                  Assert.Empty(Directory.GetFiles(area))
+              End Function)
+    End Sub
+
+    <Fact>
     Public Sub UnreadablePresentationGivesTheMessageAndNoPages()
         RunUi(Async Function()
                   Dim mainWindow = Await ShowMainWindow("A," & NewFolder())

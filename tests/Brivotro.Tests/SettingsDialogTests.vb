@@ -69,7 +69,7 @@ Public Class SettingsDialogTests
     <Fact>
     Public Sub AreaSettingsSavesTheEditedRowsAndTheTilesFollow()
         RunUi(Async Function()
-                  Dim mainWindow = Await ShowMainWindow("A,/boards/a", "B,/boards/b")
+                  Dim mainWindow = Await ShowMainWindow("A,/boards/a", "B,/boards/b,2")
                   OnDialog(Of Brivotro.AreaConfigForm)(
                       Sub(dialog)
                           Dim grid = dialog.AreaGridView
@@ -85,8 +85,9 @@ Public Class SettingsDialogTests
                           Raise(dialog.btnSave, "OnClick", EventArgs.Empty)
                       End Sub)
                   ClickMenu(mainWindow, "表示先エリア設定(&A)...")
-                  Assert.Equal({"B,/boards/b", "C,/boards/c"}, File.ReadAllLines(mainWindow.AreaConfigPath))
+                  Assert.Equal({"B,/boards/b,2", "C,/boards/c"}, File.ReadAllLines(mainWindow.AreaConfigPath))
                   Assert.Equal({"B", "C"}, AllControls(mainWindow.AreaGroupBox).OfType(Of Label)().Select(Function(label) label.Text))
+                  Assert.Equal("/boards/b,2", CType(TileButton(mainWindow, "B", "プレビュー").Tag, Tuple(Of String, String)).Item2)
               End Function)
     End Sub
 
