@@ -169,11 +169,13 @@ Partial Public Class Form1
                                         If showResendProgress Then
                                             updateExcelProgress(18, "PowerPointを登録用画像へ変換しています")
                                         End If
+                                        Dim powerPointApp As PowerPoint.Application = Nothing
+                                        Dim powerPointPresentation As PowerPoint.Presentation = Nothing
                                         Try
-                                            Dim powerPointApp As New PowerPoint.Application
+                                            powerPointApp = New PowerPoint.Application
                                             ' Opens with ReadOnly, Untitled and WithWindow all
                                             ' false, so PowerPoint shows no window.
-                                            Dim powerPointPresentation As PowerPoint.Presentation = powerPointApp.Presentations.Open(sourceFilePath, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse)
+                                            powerPointPresentation = powerPointApp.Presentations.Open(sourceFilePath, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse)
                                             ' Only kept slides advance outputPageNumber, so output
                                             ' numbering has no gaps. With slides 1-5 and slide 2
                                             ' deleted, slide 3 becomes "_2.png" and slide 5
@@ -214,6 +216,19 @@ Partial Public Class Form1
                                         Catch ex As Exception
                                             MessageBox.Show("このPCにはパワーポイントがインストールされていない為、送信できません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                             Exit Sub
+                                        Finally
+                                            ' After a failure the presentation and PowerPoint are
+                                            ' still open here; after a release both are Nothing.
+                                            Try
+                                                If powerPointPresentation IsNot Nothing Then powerPointPresentation.Close()
+                                            Catch ex As Exception
+                                            End Try
+                                            Try
+                                                If powerPointApp IsNot Nothing Then powerPointApp.Quit()
+                                            Catch ex As Exception
+                                            End Try
+                                            releaseComObject(powerPointPresentation)
+                                            releaseComObject(powerPointApp)
                                         End Try
 
                                     Case ".xlsx", ".xlsm", ".xls", ".xlsb"
