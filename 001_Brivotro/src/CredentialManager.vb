@@ -70,11 +70,10 @@ Public Class CredentialManager
 
     Public Shared Function RegisterWindowsCredential(host As String, user As String, pass As String) As Boolean
         Try
-            Dim server = host
             Try
                 ' Any existing domain entry for the host is removed first so the write below
                 ' replaces it. A failed delete, for example when there is no entry, is ignored.
-                CredDelete(server, CRED_TYPE_DOMAIN_PASSWORD, 0)
+                CredDelete(host, CRED_TYPE_DOMAIN_PASSWORD, 0)
             Catch
             End Try
             ' The stored user name is prefixed with the host, for example "PC01" and "icv_user"
@@ -88,7 +87,7 @@ Public Class CredentialManager
 
             Dim cred = New CREDENTIAL With {
                 .Type = CRED_TYPE_DOMAIN_PASSWORD,
-                .TargetName = server,
+                .TargetName = host,
                 .UserName = user,
                 .CredentialBlob = passPtr,
                 .CredentialBlobSize = passBytes.Length,

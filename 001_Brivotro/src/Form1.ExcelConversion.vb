@@ -410,7 +410,7 @@ Partial Public Class Form1
             Throw New Exception("PDFへ出力するExcelシートがありません。")
         End If
 
-        Dim sheets As Object = Nothing
+        Dim singleSheet As Object = Nothing
         Dim selectedSheets As Object = Nothing
         Dim activeSheet As Object = Nothing
 
@@ -418,8 +418,8 @@ Partial Public Class Form1
             If sheetNames.Count = 1 Then
                 ' 1シートだけの場合は Select と ActiveSheet 経由の取得を省き、
                 ' シートから直接エクスポートする（選択変更を抑止）
-                sheets = workbook.Worksheets(sheetNames(0))
-                sheets.ExportAsFixedFormat(0, outputPdfPath, 0, True, False)
+                singleSheet = workbook.Worksheets(sheetNames(0))
+                singleSheet.ExportAsFixedFormat(0, outputPdfPath, 0, True, False)
             Else
                 ' Selecting several sheets as a group makes ActiveSheet.ExportAsFixedFormat write
                 ' the whole selection into one PDF.
@@ -433,7 +433,7 @@ Partial Public Class Form1
             ' Released in reverse order of acquisition. Unused references are Nothing.
             releaseComObject(activeSheet)
             releaseComObject(selectedSheets)
-            releaseComObject(sheets)
+            releaseComObject(singleSheet)
         End Try
     End Sub
 

@@ -317,7 +317,7 @@ Partial Public Class Form1
             Dim lastOutputCount As Integer = -1
             Dim lastOutputChangeAt As Date = Date.UtcNow
             Dim allFilesReadyAt As Date = Date.MinValue
-            Dim waitingAllFilesReady As Boolean = False
+            Dim killedAfterAllFilesReady As Boolean = False
             Dim outputCount As Integer = 0
             Try
                 'PDF2PNG.exeは全ページ出力後も終了しないプログラムのため、生成完了で区切る
@@ -359,7 +359,7 @@ Partial Public Class Form1
                                         ' This marks that the tool was ended here on purpose, so
                                         ' the nonzero exit code from Kill is not reported as a
                                         ' failed conversion below.
-                                        waitingAllFilesReady = True
+                                        killedAfterAllFilesReady = True
                                         pdf2PngProcess.WaitForExit(1500)
                                     End If
                                 End If
@@ -385,7 +385,7 @@ Partial Public Class Form1
 
                 ' A nonzero exit code from a tool that quit on its own is an error only when the
                 ' page count is unknown or the pages are not all present.
-                If pdf2PngProcess.HasExited AndAlso pdf2PngProcess.ExitCode <> 0 AndAlso Not waitingAllFilesReady Then
+                If pdf2PngProcess.HasExited AndAlso pdf2PngProcess.ExitCode <> 0 AndAlso Not killedAfterAllFilesReady Then
                     If totalPages <= 0 OrElse Not areExcelPngFilesReady(outputFolder, baseName, totalPages) Then
                         Throw New Exception("PDF2PNG.exeの変換に失敗しました。終了コード=" & pdf2PngProcess.ExitCode.ToString &
                                             "、出力済み=" & outputCount.ToString & "枚")
@@ -704,7 +704,7 @@ Partial Public Class Form1
     Private Function setExcelPrintAreaToOnePage(worksheet As Object, printArea As String) As Double
         Dim pageSetup As Object = Nothing
         Dim sourceRange As Object = Nothing
-        Dim printAreaWidth As Double = 1
+        Dim printAreaRatio As Double = 1
         Try
             pageSetup = worksheet.PageSetup
             pageSetup.PrintArea = printArea
@@ -712,7 +712,7 @@ Partial Public Class Form1
             Dim sourceWidth As Double = sourceRange.Width
             Dim sourceHeight As Double = sourceRange.Height
             If sourceWidth > 0 AndAlso sourceHeight > 0 Then
-                printAreaWidth = sourceWidth / sourceHeight
+                printAreaRatio = sourceWidth / sourceHeight
             End If
             ' Equal sides are treated as landscape.
             If sourceWidth >= sourceHeight Then
@@ -739,7 +739,7 @@ Partial Public Class Form1
             pageSetup.CenterFooter = ""
             pageSetup.RightFooter = ""
             pageSetup.PrintHeadings = False
-            Return printAreaWidth
+            Return printAreaRatio
         Finally
             releaseComObject(sourceRange)
             releaseComObject(pageSetup)

@@ -416,7 +416,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function captureExcelPrintAreaBitmap(excelApp As Object, worksheet As Object, printArea As String) As Bitmap
         Dim printRange As Object = Nothing
-        Dim clipboardInstance As Image = Nothing
+        Dim clipboardImage As Image = Nothing
         Dim result As Bitmap = Nothing
 
         Try
@@ -451,11 +451,11 @@ Partial Public Class Form1
                     Application.DoEvents()
                     Thread.Sleep(100 + ((attempt - 1) * 80))
                     If Clipboard.ContainsImage() Then
-                        clipboardInstance = Clipboard.GetImage()
-                        If clipboardInstance IsNot Nothing Then
+                        clipboardImage = Clipboard.GetImage()
+                        If clipboardImage IsNot Nothing Then
                             ' Copies into a new Bitmap so the clipboard image can be disposed
                             ' in Finally without affecting the result.
-                            result = New Bitmap(clipboardInstance)
+                            result = New Bitmap(clipboardImage)
                             Exit For
                         End If
                     End If
@@ -483,8 +483,8 @@ Partial Public Class Form1
                 Clipboard.Clear()
             Catch ignoredClear As Exception
             End Try
-            If clipboardInstance IsNot Nothing Then
-                clipboardInstance.Dispose()
+            If clipboardImage IsNot Nothing Then
+                clipboardImage.Dispose()
             End If
             ' printRange is still Nothing here if Range() threw.
             releaseComObject(printRange)

@@ -227,24 +227,24 @@ Partial Public Class Form1
 
     Private Function createPowerPointPreviewPages(ByVal pptFilePath As String, ByVal previewFolder As String) As List(Of PreviewPageInfo)
         Dim pages As New List(Of PreviewPageInfo)()
-        Dim pptx As Microsoft.Office.Interop.PowerPoint.Application = Nothing
-        Dim pptPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim powerPointApp As Microsoft.Office.Interop.PowerPoint.Application = Nothing
+        Dim powerPointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
-            pptx = New Microsoft.Office.Interop.PowerPoint.Application()
-            pptPresentation = pptx.Presentations.Open(pptFilePath, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse)
+            powerPointApp = New Microsoft.Office.Interop.PowerPoint.Application()
+            powerPointPresentation = powerPointApp.Presentations.Open(pptFilePath, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse)
 
             ' Slide size in points is doubled, with a floor of 1280x720 applied to width and
             ' height separately. A 960x540 pt slide gives 1920x1080.
-            Dim widthPx As Integer = Math.Max(1280, CInt(pptPresentation.PageSetup.SlideWidth * 2.0))
-            Dim heightPx As Integer = Math.Max(720, CInt(pptPresentation.PageSetup.SlideHeight * 2.0))
+            Dim widthPx As Integer = Math.Max(1280, CInt(powerPointPresentation.PageSetup.SlideWidth * 2.0))
+            Dim heightPx As Integer = Math.Max(720, CInt(powerPointPresentation.PageSetup.SlideHeight * 2.0))
 
             ' The Slides collection is 1-based, so slideIndex is also the original slide
             ' number.
-            For slideIndex = 1 To pptPresentation.Slides.Count
+            For slideIndex = 1 To powerPointPresentation.Slides.Count
                 Dim pptSlide As Microsoft.Office.Interop.PowerPoint.Slide = Nothing
                 Try
-                    pptSlide = pptPresentation.Slides(slideIndex)
+                    pptSlide = powerPointPresentation.Slides(slideIndex)
                     Dim previewImagePath As String = Path.Combine(previewFolder, "ppt_" & slideIndex.ToString("0000") & ".png")
                     pptSlide.Export(previewImagePath, "PNG", widthPx, heightPx)
                     pages.Add(New PreviewPageInfo(slideIndex, previewImagePath, "スライド " & slideIndex.ToString()))
@@ -261,29 +261,29 @@ Partial Public Class Form1
             ' Closes the presentation, then quits PowerPoint, then releases both. Each step is
             ' guarded so a failure cannot skip the next.
             Try
-                If pptPresentation IsNot Nothing Then
-                    pptPresentation.Close()
+                If powerPointPresentation IsNot Nothing Then
+                    powerPointPresentation.Close()
                 End If
             Catch ex As Exception
             End Try
 
             Try
-                If pptx IsNot Nothing Then
-                    pptx.Quit()
+                If powerPointApp IsNot Nothing Then
+                    powerPointApp.Quit()
                 End If
             Catch ex As Exception
             End Try
 
-            If pptPresentation IsNot Nothing Then
+            If powerPointPresentation IsNot Nothing Then
                 Try
-                    Marshal.ReleaseComObject(pptPresentation)
+                    Marshal.ReleaseComObject(powerPointPresentation)
                 Catch ex As Exception
                 End Try
             End If
 
-            If pptx IsNot Nothing Then
+            If powerPointApp IsNot Nothing Then
                 Try
-                    Marshal.ReleaseComObject(pptx)
+                    Marshal.ReleaseComObject(powerPointApp)
                 Catch ex As Exception
                 End Try
             End If

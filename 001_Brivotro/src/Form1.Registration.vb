@@ -135,10 +135,10 @@ Partial Public Class Form1
                                 End If
                             Else
                                 ' fileTypeを取り出し、変換を実施
-                                Dim printFilePath1 As String
+                                Dim pdfWorkCopyPath As String
                                 ' The PDF is converted from a copy in workDir named with coreName,
                                 ' not from the source path.
-                                printFilePath1 = workDir + "\" + coreName + sourceExtension
+                                pdfWorkCopyPath = workDir + "\" + coreName + sourceExtension
                                 Dim lowerExtension As String = LCase(sourceExtension)
 
                                 Select Case lowerExtension
@@ -146,7 +146,7 @@ Partial Public Class Form1
                                         If showResendProgress Then
                                             updateExcelProgress(22, "PDFを登録用画像へ変換しています")
                                         End If
-                                        File.Copy(sourceFilePath, printFilePath1, True)
+                                        File.Copy(sourceFilePath, pdfWorkCopyPath, True)
                                         ' The DPI is read from the label text after the first "_",
                                         ' so "..._150" gives 150. With no "_" part, dpi keeps its
                                         ' current value. A non-numeric part makes TryParse set it
@@ -155,7 +155,7 @@ Partial Public Class Form1
                                         If typeWord.Count >= 2 Then
                                             Integer.TryParse(typeWord(1), dpi)
                                         End If
-                                        runPdf2Png(printFilePath1, folderPath, dpi, False, 22, 87, "PDFを登録用画像へ変換しています")
+                                        runPdf2Png(pdfWorkCopyPath, folderPath, dpi, False, 22, 87, "PDFを登録用画像へ変換しています")
                                         If showResendProgress Then
                                             updateExcelProgress(88, "PDF画像を整理しています")
                                         End If
@@ -311,7 +311,7 @@ Partial Public Class Form1
                     End If
                     ' Reached only when no Exit Sub above was taken, so the period is logged only
                     ' after a completed send or the "no folder" message.
-                    addLogDic(kikanStr)
+                    addKikanLog(kikanStr)
                 Catch ex As Exception
                     closeExcelProgress()
                     MessageBox.Show("ファイルの送信中にエラーが発生しました。エラーメッセージ: " & ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -495,7 +495,7 @@ Partial Public Class Form1
     ''' Moves an existing entry to the end instead of duplicating it: [A,B,C] plus A gives [B,C,A].
     ''' If the entry is already newest, nothing changes and nothing is saved.
     ''' </summary>
-    Private Sub addLogDic(ByVal kikan As String)
+    Private Sub addKikanLog(ByVal kikan As String)
         '期間ログ(kikanLog)を更新
         If Not isValidPeriodHistory(kikan) Then
             Exit Sub

@@ -109,10 +109,10 @@ Partial Public Class Form1
         ' ファイルが選択された場合に実行
         If ofd.ShowDialog() = DialogResult.OK Then
 
-            Dim folderPath As String = ofd.FileName
+            Dim filePath As String = ofd.FileName
 
             ' 選択されたフォルダを設定に保存
-            My.Settings.lastSelectedFolder = Path.GetDirectoryName(folderPath)
+            My.Settings.lastSelectedFolder = Path.GetDirectoryName(filePath)
             My.Settings.Save()
 
             setSource(ofd.FileName)

@@ -84,8 +84,8 @@ Partial Public Class Form1
 
         ' The progress dialog is shown for every extension except the Excel ones. The Excel branch
         ' reports no progress steps.
-        Dim showExcelLoading As Boolean = Not isExcelExtension(Me.sourceExtension)
-        If showExcelLoading Then
+        Dim showLoadingProgress As Boolean = Not isExcelExtension(Me.sourceExtension)
+        If showLoadingProgress Then
             showExcelProgress("ファイルを読み込み中")
             updateExcelProgress(5, "ファイルを確認しています")
         End If
@@ -97,10 +97,10 @@ Partial Public Class Form1
             ' ".PDF" is treated as ".pdf".
             Select Case LCase(Me.sourceExtension)
                 Case ".jpg", ".bmp", ".png", ".gif"
-                    If showExcelLoading Then updateExcelProgress(70, "画像を読み込んでいます")
+                    If showLoadingProgress Then updateExcelProgress(70, "画像を読み込んでいます")
                     previewPages.Add(New PreviewPageInfo(1, Me.sourceFilePath, "画像"))
                 Case ".pdf"
-                    If showExcelLoading Then updateExcelProgress(18, "PDFをプレビュー変換しています")
+                    If showLoadingProgress Then updateExcelProgress(18, "PDFをプレビュー変換しています")
                     ' Without PDF2PNG.exe in homeDir, only a message is shown and the PDF gets no
                     ' preview pages.
                     If Not File.Exists(Path.Combine(homeDir, "PDF2PNG.exe")) Then
@@ -108,14 +108,14 @@ Partial Public Class Form1
                     Else
                         Dim previewDir As String = createPreviewSessionDir()
                         previewPages.AddRange(createPdfPreviewPages(Me.sourceFilePath, previewDir))
-                        If showExcelLoading Then updateExcelProgress(88, "PDFプレビューを読み込んでいます")
+                        If showLoadingProgress Then updateExcelProgress(88, "PDFプレビューを読み込んでいます")
                     End If
                 Case ".ppt", ".pptx"
-                    If showExcelLoading Then updateExcelProgress(18, "PowerPointをプレビュー変換しています")
+                    If showLoadingProgress Then updateExcelProgress(18, "PowerPointをプレビュー変換しています")
                     Try
                         Dim previewDir As String = createPreviewSessionDir()
                         previewPages.AddRange(createPowerPointPreviewPages(Me.sourceFilePath, previewDir))
-                        If showExcelLoading Then updateExcelProgress(88, "PowerPointプレビューを読み込んでいます")
+                        If showLoadingProgress Then updateExcelProgress(88, "PowerPointプレビューを読み込んでいます")
                     Catch comex As COMException
                         MessageBox.Show("このPCにはPowerPointがインストールされていないか、ファイルを開けないためプレビューできません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
@@ -149,7 +149,7 @@ Partial Public Class Form1
             updatePreviewNavigation()
         Finally
             Cursor.Current = Cursors.Default
-            If showExcelLoading Then
+            If showLoadingProgress Then
                 updateExcelProgress(100, "プレビューの準備が完了しました")
                 ' Keeps the 100% state on screen for 120 ms before the dialog closes. The UI
                 ' thread is blocked for that time.
@@ -311,13 +311,12 @@ Partial Public Class Form1
         calendarButton.UseVisualStyleBackColor = False
         ToolTip1.SetToolTip(calendarButton, tooltipText)
 
-        Dim targetPicker As DateTimePicker = picker
         Dim targetTextBox As Label = textBox
         Dim targetCalendarButton As Button = calendarButton
         ' VB lambdas cannot capture ByRef parameters. The handlers therefore capture the local
         ' copies made just above, which refer to the same new controls.
         AddHandler targetCalendarButton.Click, Sub(sender As Object, e As EventArgs)
-                                                   showDateCalendarPopup(targetPicker, targetCalendarButton)
+                                                   showDateCalendarPopup(picker, targetCalendarButton)
                                                End Sub
         inputPanel.Controls.Add(targetCalendarButton)
         AddHandler inputPanel.Resize, Sub(sender As Object, e As EventArgs)
@@ -529,7 +528,7 @@ Partial Public Class Form1
         makeSendFilePath()
     End Sub
 
-    Private Sub TrackBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles WaitTrackBar.ValueChanged
+    Private Sub WaitTrackBar_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles WaitTrackBar.ValueChanged
         ToolTip1.SetToolTip(WaitTrackBar, WaitTrackBar.Value.ToString & "秒")
         updateWaitControls()
 

@@ -67,8 +67,8 @@ Partial Public Class Form1
                                      tomorrow.ToString("yyyy/MM/dd")
 
         ' Days until Sunday: Sunday gives 0, so "this week" ends today. A Wednesday (3) gives 4.
-        Dim sat As Integer = (7 - today.DayOfWeek) Mod 7
-        Dim sunday As Date = today.AddDays(sat)
+        Dim daysUntilSunday As Integer = (7 - today.DayOfWeek) Mod 7
+        Dim sunday As Date = today.AddDays(daysUntilSunday)
         ' Next week always ends on the Sunday 7 days after this week's end, which is 7 to 13 days
         ' from today.
         Dim nextSunday As Date = sunday.AddDays(7)
