@@ -114,7 +114,7 @@ Public Class DarkSlider
         Dim tickValue As Integer = minimumValue
         Using tickPen As New Pen(tickTopColor, 1.0F)
             Do While tickValue <= maximumValue
-                Dim ratio As Double = CDbl(tickValue - minimumValue) / CDbl(range)
+                Dim ratio As Double = (tickValue - minimumValue) / range
                 Dim tickX As Integer = leftPadding + CInt(trackWidth * ratio)
                 e.Graphics.DrawLine(tickPen, tickX, trackY + 8, tickX, trackY + 12)
                 tickValue += tickFrequencyValue
@@ -127,7 +127,7 @@ Public Class DarkSlider
             End If
         End Using
 
-        Dim thumbRatio As Double = CDbl(currentValue - minimumValue) / CDbl(range)
+        Dim thumbRatio As Double = (currentValue - minimumValue) / range
         ' Example: width 220 gives trackWidth 200. With range 0 to 10 and value 5, thumbX = 10 +
         ' 100 = 110.
         Dim thumbX As Integer = leftPadding + CInt(trackWidth * thumbRatio)
@@ -203,7 +203,7 @@ Public Class DarkSlider
         Dim rightPadding As Integer = 10
         Dim trackWidth As Integer = Math.Max(1, ClientSize.Width - leftPadding - rightPadding)
         Dim clampedX As Integer = Math.Max(leftPadding, Math.Min(leftPadding + trackWidth, mouseX))
-        Dim ratio As Double = CDbl(clampedX - leftPadding) / CDbl(trackWidth)
+        Dim ratio As Double = (clampedX - leftPadding) / trackWidth
         ' Example: trackWidth 200 and range 0 to 10. Mouse x 115 gives ratio 0.525 and 5.25, which
         ' CInt rounds to 5.
         Dim newValue As Integer = minimumValue + CInt((maximumValue - minimumValue) * ratio)

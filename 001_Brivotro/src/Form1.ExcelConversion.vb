@@ -148,7 +148,7 @@ Partial Public Class Form1
     Private Function findExcelOuterMarginVertical(ByVal pixelBytes() As Byte, ByVal stride As Integer, ByVal imageWidth As Integer, ByVal imageHeight As Integer, ByVal startX As Integer, ByVal direction As Integer, ByVal maxTrimPixel As Integer, ByVal whiteThreshold As Integer, ByVal contentFraction As Double) As Integer
         ' 行をサンプリングし、非白の画素数が一定数に達した最初のラインを外側余白の境目とする。
         Const sampleStep As Integer = 2
-        Dim sampledRowCount As Integer = CInt(Math.Ceiling(imageHeight / CDbl(sampleStep)))
+        Dim sampledRowCount As Integer = CInt(Math.Ceiling(imageHeight / sampleStep))
         ' For example, a height of 1000 gives 500 samples. 500 * 0.003 = 1.5, which rounds up to
         ' 2. A height of 2000 needs 3. The minimum of 2 keeps a single stray pixel from counting
         ' as content.
@@ -186,7 +186,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function findExcelOuterMarginHorizontal(ByVal pixelBytes() As Byte, ByVal stride As Integer, ByVal imageWidth As Integer, ByVal imageHeight As Integer, ByVal startY As Integer, ByVal direction As Integer, ByVal maxTrimPixel As Integer, ByVal whiteThreshold As Integer, ByVal contentFraction As Double) As Integer
         Const sampleStep As Integer = 2
-        Dim sampledColumnCount As Integer = CInt(Math.Ceiling(imageWidth / CDbl(sampleStep)))
+        Dim sampledColumnCount As Integer = CInt(Math.Ceiling(imageWidth / sampleStep))
         Dim requiredCount As Integer = Math.Max(2, CInt(Math.Ceiling(sampledColumnCount * contentFraction)))
 
         For trimPixelIndex As Integer = 0 To maxTrimPixel - 1
@@ -317,7 +317,7 @@ Partial Public Class Form1
                         ' For example, with start 40, end 80 and 3 of 6 pages done: 40 + round(0.5
                         ' * 40) = 60. The Math.Min clamp keeps extra files from pushing past
                         ' progressEnd.
-                        stepProgress += CInt(Math.Round(Math.Min(currentPngCount, expectedPageCount) / CDbl(expectedPageCount) * (progressEnd - progressStart)))
+                        stepProgress += CInt(Math.Round(Math.Min(currentPngCount, expectedPageCount) / expectedPageCount * (progressEnd - progressStart)))
                     End If
 
                     updateExcelProgress(stepProgress, "PDFをPNGへ変換しています (" & Math.Min(currentPngCount, expectedPageCount).ToString() & "/" & expectedPageCount.ToString() & ")")
@@ -528,7 +528,7 @@ Partial Public Class Form1
                 Dim longSidePixels As Integer = Math.Max(targetWidth, targetHeight)
 
                 If longSidePixels > maxLongSidePixels Then
-                    Dim downScaleRatio As Double = maxLongSidePixels / CDbl(longSidePixels)
+                    Dim downScaleRatio As Double = maxLongSidePixels / longSidePixels
                     targetWidth = Math.Max(1, CInt(Math.Round(targetWidth * downScaleRatio)))
                     targetHeight = Math.Max(1, CInt(Math.Round(targetHeight * downScaleRatio)))
                 End If
@@ -644,7 +644,7 @@ Partial Public Class Form1
                 releaseComObject(worksheet)
 
                 ' For example, with 3 sheets the progress goes 27, 33, 40.
-                Dim stepProgress As Integer = 20 + CInt(Math.Round(sheetIndex / CDbl(Math.Max(1, worksheetCount)) * 20))
+                Dim stepProgress As Integer = 20 + CInt(Math.Round(sheetIndex / Math.Max(1, worksheetCount) * 20))
                 updateExcelProgress(stepProgress, "印刷範囲を確認しています (" & sheetIndex.ToString() & "/" & worksheetCount.ToString() & ")")
             Next
 

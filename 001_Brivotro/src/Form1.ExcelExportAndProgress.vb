@@ -337,7 +337,7 @@ Partial Public Class Form1
                                 ' Example: start 20, end 80, 5 of 10 pages gives 20 + floor(0.5 ×
                                 ' 60) = 50. The value is capped at end - 1, so the end value is
                                 ' shown only after the loop finishes.
-                                progressValue += CInt(Math.Floor(CDbl(Math.Min(outputCount, totalPages)) / totalPages * (progressEnd - progressStart)))
+                                progressValue += CInt(Math.Floor(Math.Min(outputCount, totalPages) / totalPages * (progressEnd - progressStart)))
                                 progressValue = Math.Min(progressValue, progressEnd - 1)
                             End If
                             Dim countMessage As String = If(totalPages > 0, outputCount.ToString() & "/" & totalPages.ToString(), outputCount.ToString() & "枚出力済み")

@@ -66,7 +66,7 @@ Partial Public Class Form1
                 Dim targetSheet As ExcelSheetInfo = sheets(i)
                 ' Per-sheet progress runs from 18 to 85. With 2 sheets it is 18+CInt(33.5)=52,
                 ' then 85.
-                updateExcelProgress(18 + CInt(CDbl(i + 1) / CDbl(sheets.Count) * 67R), "ページを直接画像化しています (" & (i + 1).ToString() & "/" & sheets.Count.ToString() & ") " & targetSheet.SheetName)
+                updateExcelProgress(18 + CInt((i + 1) / sheets.Count * 67R), "ページを直接画像化しています (" & (i + 1).ToString() & "/" & sheets.Count.ToString() & ") " & targetSheet.SheetName)
                 worksheet = workbook.Worksheets(targetSheet.SheetName)
 
                 Dim pages As List(Of String) = exportExcelPrintAreaPagesDirect(excelApp, worksheet, targetSheet.PrintArea, excelWorkFolder, "sheet" & (i + 1).ToString("0000"), outputDpi, 2048)
@@ -92,7 +92,7 @@ Partial Public Class Form1
                 File.Copy(excelPngs(i), destinationPath, True)
                 ' Progress is measured against all exported pages, so with exclusions it stops
                 ' short of 99 before the final 100.
-                updateExcelProgress(86 + CInt(CDbl(pageCounter) / CDbl(Math.Max(1, excelPngs.Count)) * 13R), "PNGを保存しています (" & pageCounter.ToString() & ")")
+                updateExcelProgress(86 + CInt(pageCounter / Math.Max(1, excelPngs.Count) * 13R), "PNGを保存しています (" & pageCounter.ToString() & ")")
             Next
 
             updateExcelProgress(100, "Excel変換が完了しました")
@@ -319,7 +319,7 @@ Partial Public Class Form1
             For index = 0 To sheets.Count - 1
                 Dim sheetInfo As ExcelSheetInfo = sheets(index)
                 ' Per-sheet progress runs from 24 to 97.
-                updateExcelProgress(24 + CInt(CDbl(index + 1) / CDbl(sheets.Count) * 73R), "ページを直接画像化しています (" & (index + 1).ToString() & "/" & sheets.Count.ToString() & ") " & sheetInfo.SheetName)
+                updateExcelProgress(24 + CInt((index + 1) / sheets.Count * 73R), "ページを直接画像化しています (" & (index + 1).ToString() & "/" & sheets.Count.ToString() & ") " & sheetInfo.SheetName)
                 worksheet = workbook.Worksheets(sheetInfo.SheetName)
 
                 ' The preview uses a fixed 144 and 1800, while convertExcelToPng uses the

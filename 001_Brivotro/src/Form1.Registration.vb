@@ -195,7 +195,7 @@ Partial Public Class Form1
                                                 If Not deletedPageNumbers.Contains(sourceSlideIndex) Then
                                                     outputPageNumber += 1
                                                     Dim slidePath As String = Path.Combine(folderPath, coreName & "_" & outputPageNumber & ".png")
-                                                    CType(slide, PowerPoint._Slide).Export(slidePath, "PNG", 0, 0)
+                                                    slide.Export(slidePath, "PNG", 0, 0)
                                                 End If
                                             Next
 

@@ -45,11 +45,7 @@ Partial Public Class Form1
             If deletedPageNumbers.Contains(pngFile.Item1) Then
                 ' A failed delete stops the registration with its error, because the page would
                 ' otherwise stay under its old name and be sent.
-                Try
-                    File.Delete(pngFile.Item2)
-                Catch ex As Exception
-                    Throw
-                End Try
+                File.Delete(pngFile.Item2)
             Else
                 keptFiles.Add(pngFile.Item2)
             End If
@@ -479,9 +475,9 @@ Partial Public Class Form1
 
         Try
             Dim currentStyle As Integer = SendMessage(picker.Handle, DTM_GETMCSTYLE, IntPtr.Zero, IntPtr.Zero).ToInt32()
-            ' 8 is MCS_NOTODAYCIRCLE and &H10 is MCS_NOTODAY. Both hide the "today" marks in the
-            ' drop-down calendar, and existing style bits are kept.
-            Dim newStyle As Integer = currentStyle Or 8 Or &H10
+            ' Both flags hide the "today" marks in the drop-down calendar, and existing style bits
+            ' are kept.
+            Dim newStyle As Integer = currentStyle Or MCS_NOTODAYCIRCLE Or MCS_NOTODAY
             SendMessage(picker.Handle, DTM_SETMCSTYLE, IntPtr.Zero, New IntPtr(newStyle))
         Catch ex As Exception
         End Try

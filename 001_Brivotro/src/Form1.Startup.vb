@@ -209,7 +209,7 @@ Partial Public Class Form1
             ' Opacity comes from the stopwatch, not from counting ticks, so the fade lasts about
             ' 400 ms however irregularly the timer fires. For example, 200 ms elapsed gives 0.5,
             ' and anything at or past 400 ms is capped at 1.0.
-            Dim opacityValue As Double = Math.Min(1.0, mainFadeWatch.Elapsed.TotalMilliseconds / 400.0)
+            Dim opacityValue As Double = Math.Min(1.0, mainFadeWatch.Elapsed.TotalMilliseconds / MainFadeDurationMs)
             Me.Opacity = opacityValue
             If opacityValue >= 1.0 Then
                 StopMainFadeIn()
@@ -492,7 +492,7 @@ Partial Public Class Form1
         sendFileTextBox.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         sendFileTextBox.Location = New Point(SendFileLabel.Right + 8, 7)
         sendFileTextBox.Height = 30
-        Dim paddedTextBox As DarkPaddedTextBox = TryCast(CObj(sendFileTextBox), DarkPaddedTextBox)
+        Dim paddedTextBox As DarkPaddedTextBox = TryCast(sendFileTextBox, DarkPaddedTextBox)
         If paddedTextBox IsNot Nothing Then
             paddedTextBox.VerticalTextPadding = 4
             paddedTextBox.HorizontalTextPadding = 5
@@ -573,7 +573,7 @@ Partial Public Class Form1
         SourceTextBox.Location = New Point(SourceLabel.Right + 8, 7)
         SourceTextBox.Height = 30
         SourceTextBox.TextAlign = HorizontalAlignment.Left
-        Dim paddedTextBox As DarkPaddedTextBox = TryCast(CObj(SourceTextBox), DarkPaddedTextBox)
+        Dim paddedTextBox As DarkPaddedTextBox = TryCast(SourceTextBox, DarkPaddedTextBox)
         If paddedTextBox IsNot Nothing Then
             paddedTextBox.CenterTextVertically = False
             paddedTextBox.VerticalCenterOffset = 0
@@ -610,7 +610,7 @@ Partial Public Class Form1
             Return
         End If
 
-        Dim paddedTextBox As DarkPaddedTextBox = TryCast(CObj(SourceTextBox), DarkPaddedTextBox)
+        Dim paddedTextBox As DarkPaddedTextBox = TryCast(SourceTextBox, DarkPaddedTextBox)
         If paddedTextBox Is Nothing Then
             Return
         End If

@@ -266,7 +266,7 @@ Public Class HelpForm
 
                 ' The height keeps the image's aspect ratio. For example, a 1000x1414 image at
                 ' width 1179 gives 1179 * 1.414 = 1667.
-                Dim pageHeight As Integer = CInt(pageWidth * (CDbl(pageBox.Image.Height) / CDbl(pageBox.Image.Width)))
+                Dim pageHeight As Integer = CInt(pageWidth * (pageBox.Image.Height / pageBox.Image.Width))
                 If pageBox.Width <> pageWidth OrElse pageBox.Height <> pageHeight Then
                     pageBox.Size = New Size(pageWidth, Math.Max(1, pageHeight))
                 End If

@@ -143,7 +143,7 @@ namespace PDF2PNG
                     // picked, they become _0001 and _0002. Four digits are zero-padded, and larger
                     // counts just get longer.
                     var path = Path.Combine(saveFolderPath, $"{pdfFileName}_{nOutput + 1:0000}.png");
-                    using (var page = doc.GetPage((uint)pn))
+                    using (var page = doc.GetPage(pn))
                     using (var pageStream = new MemoryStream())
                     using (var outRaStream = pageStream.AsRandomAccessStream()) {
                         var pdfPageRenderOptions = new PdfPageRenderOptions();

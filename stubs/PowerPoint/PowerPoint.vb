@@ -86,7 +86,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Property
     End Class
 
-    Public Class _Slide
+    Public Class Slide
         Private ReadOnly owner As Presentation
 
         Public Sub New(presentation As Presentation, index As Integer)
@@ -111,14 +111,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                     image.Save(stream, Imaging.ImageFormat.Png)
                 End Using
             End Using
-        End Sub
-    End Class
-
-    Public Class Slide
-        Inherits _Slide
-
-        Public Sub New(presentation As Presentation, index As Integer)
-            MyBase.New(presentation, index)
         End Sub
     End Class
 End Namespace
