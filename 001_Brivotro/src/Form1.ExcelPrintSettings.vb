@@ -14,8 +14,8 @@ Partial Public Class Form1
     ''' is rewritten under the current name in normalised form.
     ''' </summary>
     Private Sub loadExcelPrintConfig()
-        ' 新名の設定ファイルが無ければ旧名 "Excel2PDFSettings.ini"、
-        ' さらに無ければ旧々名 "ExcelPdfSettings.ini" を順に見る（後段で新名に移行保存）。
+        ' 新名の設定ファイルが無ければ旧名 "Brivotro\excelOutputConfig.dat"、
+        ' さらに無ければ旧々名 "excelPrintConfig.dat" を順に見る（後段で新名に移行保存）。
         Dim settingsPath As String = ExcelPrintConfigPath
         If Not File.Exists(settingsPath) Then
             If File.Exists(PreviousNameExcelPrintConfigPath) Then
@@ -124,8 +124,8 @@ Partial Public Class Form1
         ' kept and saved.
         excelIncludePaperMargins = True
         If excelOrientationName <> "横" Then excelOrientationName = "縦"
-        ' 旧名（Excel2PDFSettings.ini）または旧々名（ExcelPdfSettings.ini）から読み込んだ場合、
-        ' 次回起動から新名（ExcelPrintSettings.ini）に統一されるよう直ちに書き込む。
+        ' 旧名（Brivotro\excelOutputConfig.dat）または旧々名（excelPrintConfig.dat）から読み込んだ場合、
+        ' 次回起動から新名（taldeNo\excelOutputConfig.dat）に統一されるよう直ちに書き込む。
         saveExcelPrintConfig()
     End Sub
 

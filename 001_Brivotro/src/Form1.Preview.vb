@@ -12,13 +12,6 @@ Imports System.Windows.Forms
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-
-    '------↓追記分ココから↓-------------------------------------------------------------------
-
-#Region "Preview navigation"
-
-#End Region
-
 #Region "Excel to PNG"
     ''' <summary>
     ''' Exports every print-area page of every target sheet, then copies the kept ones to
@@ -534,5 +527,4 @@ Partial Public Class Form1
     End Sub
 
 #End Region
-    '------↑追記分ココまで↑-------------------------------------------------------------------
 End Class

@@ -6,10 +6,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    '  作業フォルダーのパス
-
-    'Windows フォーム デザイナーで必要です。
-
     Private Sub sendButton_MouseDown(sender As Object, e As MouseEventArgs)
         '　Tagプロパティがフォルダパスの文字列かを確認してからフォルダパスを取得
         Dim btn As Button = TryCast(sender, Button)
